@@ -833,7 +833,7 @@ Public Class StReports
                 sDetails = sDetails.Append("<td colspan=""4"" align=""right"" class=""" & classText3 & """></td>")
             End If
             sDetails = sDetails.Append("<td align=""right"" class=""" & classText3 & """>" & Format(QtyByDept, FormatOfNumber.Rows(0).Item("QtyFormat")) & "</td>")
-            sDetails = sDetails.Append("<td align=""right"" class=""" & classText3 & """>" & Format(QtyByDept / TotalQty, FormatOfNumber.Rows(0).Item("PercentFormat")) & "%</td>")
+            sDetails = sDetails.Append("<td align=""right"" class=""" & classText3 & """>" & Format(QtyByDept / TotalQty, FormatOfNumber.Rows(0).Item("PercentFormat")) & "</td>")
             sDetails = sDetails.Append("<td align=""right"" class=""" & classText3 & """>" & Format(PriceByDept, FormatOfNumber.Rows(0).Item("CurrencyFormat")) & "</td>")
             sDetails = sDetails.Append("<td align=""right"" class=""" & classText3 & """>" & Format(PriceByDept / TotalProductRetailPrice, FormatOfNumber.Rows(0).Item("PercentFormat")) & "</td>")
             sDetails = sDetails.Append("<td align=""right"" class=""" & classText3 & """>" & Format(RetailPriceByDept + ProductDiscountByDept, FormatOfNumber.Rows(0).Item("CurrencyFormat")) & "</td>")
@@ -872,7 +872,7 @@ Public Class StReports
         grandTotal = GrandTotalNoVatDiscount
         ResultString = sDetails.ToString
 
-        Return tmpOutputString
+        Return ResultString
 
     End Function
 
