@@ -115,7 +115,9 @@ Public Class ReportTests
                       "|P002|1xSoup**|0.00| | | |0.00|E|", _
                       "|P003|Old bread|5.00|4|20.00|0.00|20.00|N|", _
                       "|SP202612/000002 : 02/12/2026 09:05|||"}, BillRows(2, html))
-        'a bill that does not exist
+        'a line of no known product and a bill of no known staff; a bill that does not exist
+        Assert.Contains("|-|-|10.00|1|10.00|0.00|10.00|V|", BillRows(7, html))
+        Assert.Contains("Received by |", BillRows(7, html))
         Assert.Equal({"Total|0|0.00|0.00|0.00||"}, BillRows(99, html))
     End Sub
 
