@@ -493,7 +493,7 @@ Public Class StReports
         DT = objDB.List(SaleCmd, objCnn)
         dtPayment = objDB.List(PaymentCmd, objCnn)
 
-        Result = SaleReportByDate(GraphData, GrayBGColor, AdminBGColor, shopList, ReportIsMultipleShop, _
+        Result = SaleReportByDate(GraphData, GrayBGColor, AdminBGColor, shopList, ReportIsMultipleShop And ViewOption <> 4, _
                                   ViewOption, StartDate, EndDate, DT, objDB.List(PaySummaryCmd, objCnn), _
                                   dtPayByCreditMoney, PayTypeList, dtPayment, DisplayGraph, ReportIsclicky, _
                                   LangID, LangPath, objCnn)

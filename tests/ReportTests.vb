@@ -72,6 +72,9 @@ Public Class ReportTests
     Public Sub ReportByMonthGivesARowAMonth()
         Assert.Equal({"November|1|50.00|0.00|50.00|", "December|2|150.00|10.00|140.00|", "Total|3|200.00|10.00|190.00|"}, _
                      Report("1", 4, startDate:="'2026-11-01'"))
+        'over every shop a month sums the bills of both shops
+        Assert.Equal({"November|1|50.00|0.00|50.00|", "December|3|200.00|10.00|190.00|", "Total|4|250.00|10.00|240.00|"}, _
+                     Report("0", 4, startDate:="'2026-11-01'"))
     End Sub
 
     <Fact>
