@@ -2,13 +2,18 @@ Namespace Global.POSMySQL.POSControl
 
     Public Class CDBUtil
 
+        'SQLParams: the values of the @names in the statement; a copy of each is handed to the command
         Public Function List(ByVal SQLStatement As String, _
-                             ByVal objCnn As MySqlConnection _
+                             ByVal objCnn As MySqlConnection, _
+                             ByVal ParamArray SQLParams() As MySqlParameter _
                              ) As DataTable
 
             Dim dt As New DataTable
             Dim adapter As New MySqlDataAdapter(SQLStatement, objCnn)
 
+            For Each param As MySqlParameter In SQLParams
+                adapter.SelectCommand.Parameters.Add(param.Clone())
+            Next
             adapter.Fill(dt)
             Return dt
 

@@ -127,6 +127,8 @@ Public Class StReports
                             ) As String
 
         Dim SQLCmd As String = ""
+        Dim SQLParams As New List(Of MySqlParameter)
+        Dim shopIDParams, docTypeParams As String
         Dim ReportIsMultipleShop As Boolean
         Dim DT As DataTable
 
@@ -170,6 +172,9 @@ Public Class StReports
 
             If shopList <> "" Then
                 shopList = Mid(shopList, 1, Len(shopList) - 2)
+            Else
+                'no shop to report on (none the staff role may see): a shop ID that no shop has
+                shopList = "-1"
             End If
 
             ReportIsMultipleShop = True
@@ -194,9 +199,10 @@ Public Class StReports
 
         'add shopid condition if shopList is not "" 
         If shopList <> "" Then
-            SQLCmd &= " AND a.ShopID IN (" & shopList & ")"
-            SQLSaleAmountVAT = SQLSaleAmountVAT & " AND ShopID IN (" & shopList & ")"
-            SQLSummarySaleReport = SQLSummarySaleReport & " AND a.ShopID IN (" & shopList & ")"
+            shopIDParams = InListParams("ShopID", shopList, SQLParams)
+            SQLCmd &= " AND a.ShopID IN (" & shopIDParams & ")"
+            SQLSaleAmountVAT = SQLSaleAmountVAT & " AND ShopID IN (" & shopIDParams & ")"
+            SQLSummarySaleReport = SQLSummarySaleReport & " AND a.ShopID IN (" & shopIDParams & ")"
         End If
 
         If Trim(DocType) <> "" Then
@@ -212,8 +218,9 @@ Public Class StReports
                 SQLSummarySaleReport = SQLSummarySaleReport & " AND a.DocType IN (" & tmpDoctypeStr & ")"
 
             Else
-                SQLCmd &= " AND a.DocType IN (" & DocType & ")"
-                SQLSummarySaleReport = SQLSummarySaleReport & " AND a.DocType IN (" & DocType & ")"
+                docTypeParams = InListParams("DocType", DocType, SQLParams)
+                SQLCmd &= " AND a.DocType IN (" & docTypeParams & ")"
+                SQLSummarySaleReport = SQLSummarySaleReport & " AND a.DocType IN (" & docTypeParams & ")"
             End If
         End If
 
@@ -223,9 +230,12 @@ Public Class StReports
         End If
 
         If StartDate <> "" And EndDate <> "" Then
-            SQLCmd &= " AND (a.SaleDate >= " & StartDate & " AND a.SaleDate < " & EndDate & ")"
-            SQLSaleAmountVAT = SQLSaleAmountVAT & " AND (PayDate >= " & StartDate & " AND PayDate < " & EndDate & ")"
-            SQLSummarySaleReport = SQLSummarySaleReport & " AND (a.SaleDate >= " & StartDate & " AND a.SaleDate < " & EndDate & ")"
+            'the dates come as SQL date literals: their values without the quotes
+            SQLParams.Add(New MySqlParameter("@StartDate", Trim(StartDate).Trim("'"c)))
+            SQLParams.Add(New MySqlParameter("@EndDate", Trim(EndDate).Trim("'"c)))
+            SQLCmd &= " AND (a.SaleDate >= @StartDate AND a.SaleDate < @EndDate)"
+            SQLSaleAmountVAT = SQLSaleAmountVAT & " AND (PayDate >= @StartDate AND PayDate < @EndDate)"
+            SQLSummarySaleReport = SQLSummarySaleReport & " AND (a.SaleDate >= @StartDate AND a.SaleDate < @EndDate)"
         End If
 
         If Trim(SQLSaleAmountVAT) = "" Then
@@ -268,14 +278,14 @@ Public Class StReports
                     "and b.PayTypeID=c.TypeID and a.TransactionStatusID=11 " & SQLCmd & _
                     " group by b.PayTypeID,c.PayType,IsSale, IsVAT, IsOtherReceipt order by b.PayTypeID,c.PayType,IsSale DESC"
 
-            DT = objDB.List(SaleCmd, objCnn)
+            DT = objDB.List(SaleCmd, objCnn, SQLParams.ToArray)
 
             outputString = ""
             grandTotal = 0
 
             SaleReportByProduct(outputString, grandTotal, VATTotal, ShowSummary, GrayBGColor, AdminBGColor, _
                                 shopList, ViewOption, StartDate, EndDate, DT, _
-                                objDB.List(PaySummaryCmd, objCnn), dtPayByCreditMoney, DocType, _
+                                objDB.List(PaySummaryCmd, objCnn, SQLParams.ToArray), dtPayByCreditMoney, DocType, _
                                 LangID, LangPath, objCnn)
 
             Return outputString
@@ -299,8 +309,8 @@ Public Class StReports
 
         ' Select Sum Command
         If ReportIsclicky Then
-            objDB.sqlExecute("DROP TABLE IF EXISTS DummyDocType", objCnn)
-            objDB.sqlExecute("create table DummyDocType (DocumentTypeID int, ComputerID int, DocumentTypeHeader varchar(50))", objCnn)
+            objDB.sqlExecute("DROP TEMPORARY TABLE IF EXISTS DummyDocType", objCnn)
+            objDB.sqlExecute("create temporary table DummyDocType (DocumentTypeID int, ComputerID int, DocumentTypeHeader varchar(50))", objCnn)
             objDB.sqlExecute("insert into DummyDocType select DocumentTypeID,ComputerID,DocumentTypeHeader from DocumentType where DocumentTypeID=11 AND langid=" & LangID.ToString, objCnn)
 
             '--- Get data only stock bill
@@ -490,15 +500,15 @@ Public Class StReports
             "and b.PayTypeID=c.TypeID and a.TransactionStatusID=11 " & SQLCmd & _
             " Group by b.PayTypeID,c.PayType,IsSale,IsVAT, IsOtherReceipt Order by b.PayTypeID,c.PayType,IsSale DESC "
 
-        DT = objDB.List(SaleCmd, objCnn)
-        dtPayment = objDB.List(PaymentCmd, objCnn)
+        DT = objDB.List(SaleCmd, objCnn, SQLParams.ToArray)
+        dtPayment = objDB.List(PaymentCmd, objCnn, SQLParams.ToArray)
 
         Result = SaleReportByDate(GraphData, GrayBGColor, AdminBGColor, shopList, ReportIsMultipleShop And ViewOption <> 4, _
-                                  ViewOption, StartDate, EndDate, DT, objDB.List(PaySummaryCmd, objCnn), _
+                                  ViewOption, StartDate, EndDate, DT, objDB.List(PaySummaryCmd, objCnn, SQLParams.ToArray), _
                                   dtPayByCreditMoney, PayTypeList, dtPayment, DisplayGraph, ReportIsclicky, _
                                   LangID, LangPath, objCnn)
 
-        objDB.sqlExecute("DROP TABLE IF EXISTS DummyDocType", objCnn)
+        objDB.sqlExecute("DROP TEMPORARY TABLE IF EXISTS DummyDocType", objCnn)
         objDB.sqlExecute("DROP TABLE IF EXISTS DummySaleSummary", objCnn)
         objDB.sqlExecute("DROP TABLE IF EXISTS DummyNoVAT", objCnn)
         objDB.sqlExecute("DROP TABLE IF EXISTS DummyProductRevenue", objCnn)
@@ -758,6 +768,7 @@ Public Class StReports
                 sDetails = sDetails.Append("<td align=""right"" class=""" & classText3 & """>" & Format(0, FormatOfNumber.Rows(0).Item("CurrencyFormat")) & "</td>")
                 sDetails = sDetails.Append("<td align=""right"" class=""" & classText3 & """>" & Format(0, FormatOfNumber.Rows(0).Item("PercentFormat")) & "</td>")
                 UnitPrice = 0
+                ProductRetailPrice = 0
             End If
 
             ' ---- Display Product's Discount ----
@@ -939,6 +950,7 @@ Public Class StReports
         Dim ShowOtherReceiptColumn As Boolean
         Dim bAutoVoid As Boolean
         Dim tmpColspan As Integer
+        Dim shopParams As New List(Of MySqlParameter)
 
         totalAmount = New Double(7) {}
 
@@ -950,7 +962,7 @@ Public Class StReports
         strGroupHeader = ""
 
         ' Check if one of shop is type "bar"
-        dtShop = objDB.List("select * from ProductLevel where ProductLevelID IN (" & groupOfShopID & ") ", objCnn)
+        dtShop = objDB.List("select * from ProductLevel where ProductLevelID IN (" & InListParams("ShopID", groupOfShopID, shopParams) & ") ", objCnn, shopParams.ToArray)
         ShowOtherReceiptColumn = False
         For i = 0 To dtShop.Rows.Count - 1
             If dtShop.Rows(i).Item("ShopType") = 1 Then
@@ -1062,7 +1074,7 @@ Public Class StReports
                 sDetails = sDetails.Append("<td align=""left"" class=""" + classText3 + """>" + dtTable.Rows(i).Item("PayTypeName") + "</td>")
                 sDetails = sDetails.Append("<td align=""left"" class=""" + classText3 + """>" + dtTable.Rows(i).Item("PaidStaffName") + "</td>")
                 If Not IsDBNull(dtTable.Rows(i).Item("PaidByName")) Then
-                    sDetails = sDetails.Append("<td align=""left"" class=""" + classText3 + """>" + dtTable.Rows(i).Item("PaidByName") + "</td>")
+                    sDetails = sDetails.Append("<td align=""left"" class=""" + classText3 + """>" + System.Net.WebUtility.HtmlEncode(dtTable.Rows(i).Item("PaidByName")) + "</td>")
                 Else
                     sDetails = sDetails.Append("<td align=""left"" class=""" & classText3 & """>" & "-" & "</td>")
                 End If
@@ -1296,7 +1308,7 @@ Public Class StReports
             For i = 0 To dtPay.Rows.Count - 1
                 paidByStr = ""
                 If Not IsDBNull(dtPay.Rows(i).Item("PaidByName")) AndAlso Trim(dtPay.Rows(i).Item("PaidByName")) <> "" Then
-                    paidByStr = " (" & Trim(dtPay.Rows(i).Item("PaidByName")) & ")"
+                    paidByStr = " (" & System.Net.WebUtility.HtmlEncode(Trim(dtPay.Rows(i).Item("PaidByName"))) & ")"
                 End If
                 If dtPay.Rows.Count > 1 Then
                     paidByStr = paidByStr & " " & Format(dtPay.Rows(i).Item("Amount"), FormatOfNumber.Rows(0).Item("CurrencyFormat"))
@@ -1314,5 +1326,23 @@ Public Class StReports
         End If
 
         Return sDetails.ToString & payResult
+    End Function
+
+    'The values of a comma separated list as the parameters @Name0,@Name1... of an IN list
+    Private Function InListParams(ByVal ParamName As String, _
+                                  ByVal ValueList As String, _
+                                  ByVal SQLParams As List(Of MySqlParameter) _
+                                  ) As String
+
+        Dim Values() As String = Split(ValueList, ",")
+        Dim i As Integer
+
+        For i = 0 To Values.Length - 1
+            SQLParams.Add(New MySqlParameter("@" & ParamName & i.ToString, Trim(Values(i))))
+            Values(i) = "@" & ParamName & i.ToString
+        Next
+
+        Return Join(Values, ",")
+
     End Function
 End Class

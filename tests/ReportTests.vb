@@ -57,8 +57,12 @@ Public Class ReportTests
                       "Total|150.00|10.00|140.00|"}, Report("1", 0))
         html = graph.Tables("Data").Rows(0)("Description")
         Assert.Contains("'BillDetailsStockOnly.aspx?ComputerID=1&ShopID=1&TransactionID=1'", html)
-        'a bar shop shows the table of the bill
-        Assert.Equal({"SM202612/000001|Staff meal|Ann Lee|Bar staff|T5|50.00|0.00|50.00|", "Total|50.00|0.00|50.00|"}, Report("2", 0))
+        'a bar shop shows the table of the bill; the payer name is text, not markup
+        Assert.Equal({"SM202612/000001|Staff meal|Ann Lee|Bar staff &lt;night&gt;|T5|50.00|0.00|50.00|", "Total|50.00|0.00|50.00|"}, Report("2", 0))
+        'the table of the receipt headers is the report's own: another of its name stays
+        Call New MySqlCommand("CREATE TABLE DummyDocType (DocumentTypeID int)", fx.Cnn).ExecuteNonQuery()
+        Report("1", 0)
+        Assert.Equal(0L, New MySqlCommand("SELECT COUNT(*) FROM DummyDocType; DROP TABLE DummyDocType", fx.Cnn).ExecuteScalar())
     End Sub
 
     <Fact>
@@ -121,6 +125,7 @@ Public Class ReportTests
         'a line of no known product and a bill of no known staff; a bill that does not exist
         Assert.Contains("|-|-|10.00|1|10.00|0.00|10.00|V|", BillRows(7, html))
         Assert.Contains("Received by |", BillRows(7, html))
+        Assert.Contains("Paid by Staff meal (Bar staff &lt;night&gt;)|", BillRows(4, html))
         Assert.Equal({"Total|0|0.00|0.00|0.00||"}, BillRows(99, html))
     End Sub
 

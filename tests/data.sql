@@ -27,5 +27,5 @@ INSERT INTO OrderDetail (OrderDetailID,TransactionID,ComputerID,ProductID,OtherF
 INSERT INTO OrderDiscountDetail VALUES (1,1,1,100,100,90),(2,1,1,30,30,30),(3,1,1,50,50,0),(1,2,1,20,20,20),(2,2,1,0,0,0),
  (1,3,1,30,30,30),(1,4,1,50,50,50),(1,5,1,30,30,30),(1,6,1,50,50,50),(1,7,1,10,10,10);
 INSERT INTO PayDetail (TransactionID,ComputerID,PayTypeID,Amount,PaidByName) VALUES
- (1,1,10,120,'Kitchen'),(2,1,11,20,NULL),(3,1,10,30,NULL),(4,1,10,50,'Bar staff'),(5,1,12,30,NULL),(6,1,11,50,NULL);
+ (1,1,10,120,'Kitchen'),(2,1,11,20,NULL),(3,1,10,30,NULL),(4,1,10,50,'Bar staff <night>'),(5,1,12,30,NULL),(6,1,11,50,NULL);
 INSERT INTO OrderTransactionFullTaxInvoice VALUES (1,1,11,7,12,2026);
