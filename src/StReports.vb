@@ -544,7 +544,6 @@ Public Class StReports
         Dim FormatOfNumber As DataTable
         Dim PreferencesObj As BackOfficeClass.Configuration.CPreferences
         Dim PreferencesDT As DataTable
-        Dim tmpOutputString As String
         Dim i As Integer
 
         Dim TreeNames As DataTable = pRoMiSeLanguage.pRoMiSeLanguage.LangInfo(6, 2, -1, LangPath)
@@ -908,7 +907,6 @@ Public Class StReports
 
         Dim classText3 As String
         Dim voidRecieptNo As String
-        Dim tmpOrderDetail As String
         Dim tmpReceiptRef As String
 
         Dim treeNames As DataTable = pRoMiSeLanguage.pRoMiSeLanguage.LangInfo(6, 2, -1, LangPath)
@@ -1015,9 +1013,9 @@ Public Class StReports
                                         "&ShopID=" & dtTable.Rows(i).Item("ShopID").ToString & _
                                         "&TransactionID=" & dtTable.Rows(i).Item("TransactionID").ToString & _
                                         "', '', 'width=750,height=600,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); " & _
-                                        "newWindow.focus()"">" & voidRecieptNo & "</a>" & tmpOrderDetail & OtherReceiptStr
+                                        "newWindow.focus()"">" & voidRecieptNo & "</a>" & OtherReceiptStr
                     Else
-                        strGroupDate = voidRecieptNo & tmpOrderDetail
+                        strGroupDate = voidRecieptNo
                     End If
 
                     row1("Description") = strGroupDate
