@@ -906,7 +906,7 @@ Public Class StReports
         Dim i As Integer
 
         Dim classText3 As String
-        Dim voidRecieptNo As String
+        Dim receiptNo As String
         Dim tmpReceiptRef As String
 
         Dim treeNames As DataTable = pRoMiSeLanguage.pRoMiSeLanguage.LangInfo(6, 2, -1, LangPath)
@@ -933,8 +933,8 @@ Public Class StReports
         Dim totalProductSalePrice As Double = 0
         Dim retailVoidSalePrice As Double = 0
 
-        Dim voidSaleDiscountByProduct As Double = 0
-        Dim voidSalePriceByProduct As Double
+        Dim saleDiscount As Double = 0
+        Dim salePrice As Double
 
         Dim totalProductSale As Double = 0
         Dim totalProductRev As Double = 0
@@ -972,8 +972,8 @@ Public Class StReports
         bAutoVoid = False
 
         For i = 0 To dtTable.Rows.Count - 1
-            voidSaleDiscountByProduct = dtTable.Rows(i).Item("TotalDiscount")
-            voidSalePriceByProduct = dtTable.Rows(i).Item("SalePrice")
+            saleDiscount = dtTable.Rows(i).Item("TotalDiscount")
+            salePrice = dtTable.Rows(i).Item("SalePrice")
 
             Dim row1 As System.Data.DataRow
             row1 = dtGraphData.NewRow()
@@ -994,9 +994,9 @@ Public Class StReports
                         tmpReceiptRef = dtTable.Rows(i).Item("DocumentTypeHeader")
                     End If
                     If IsDBNull(dtTable.Rows(i).Item("ReceiptID")) Or IsDBNull(dtTable.Rows(i).Item("ReceiptMonth")) Or IsDBNull(dtTable.Rows(i).Item("ReceiptYear")) Then
-                        voidRecieptNo = "-"
+                        receiptNo = "-"
                     Else
-                        voidRecieptNo = FormatDocNumber.GetReceiptHeader(tmpReceiptRef, _
+                        receiptNo = FormatDocNumber.GetReceiptHeader(tmpReceiptRef, _
                                                                         dtTable.Rows(i).Item("ReceiptYear"), dtTable.Rows(i).Item("ReceiptMonth"), dtTable.Rows(i).Item("ReceiptID"))
                     End If
 
@@ -1008,14 +1008,14 @@ Public Class StReports
                     Else
                         OtherReceiptStr = ""
                     End If
-                    If voidRecieptNo <> "-" Then
+                    If receiptNo <> "-" Then
                         strGroupDate = "<a class=""smallText"" href=""JavaScript: newWindow = window.open( 'BillDetailsStockOnly.aspx?ComputerID=" & dtTable.Rows(i).Item("ComputerID").ToString & _
                                         "&ShopID=" & dtTable.Rows(i).Item("ShopID").ToString & _
                                         "&TransactionID=" & dtTable.Rows(i).Item("TransactionID").ToString & _
                                         "', '', 'width=750,height=600,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); " & _
-                                        "newWindow.focus()"">" & voidRecieptNo & "</a>" & OtherReceiptStr
+                                        "newWindow.focus()"">" & receiptNo & "</a>" & OtherReceiptStr
                     Else
-                        strGroupDate = voidRecieptNo
+                        strGroupDate = receiptNo
                     End If
 
                     row1("Description") = strGroupDate
@@ -1025,20 +1025,20 @@ Public Class StReports
                 End If
             End If
 
-            row1("Value1") = voidSalePriceByProduct
+            row1("Value1") = salePrice
             dtGraphData.Rows.Add(row1)
 
             If DisplayReceipt Then
                 If dtTable.Rows(i).Item("TransactionStatusID") = 11 Then
                     classText3 = "smallText"
                     totalProductRev = totalProductRev + dtTable.Rows(i).Item("TotalRetailPrice")
-                    totalProductDisc = totalProductDisc + voidSaleDiscountByProduct
+                    totalProductDisc = totalProductDisc + saleDiscount
                     totalProductPayPrice = totalProductPayPrice + (dtTable.Rows(i).Item("ServiceCharge") + dtTable.Rows(i).Item("ServiceChargeVAT"))
                     totalProductDiscount = totalProductDiscount + dtTable.Rows(i).Item("ServiceChargeVAT")
 
-                    totalProductRetailPrice = totalProductRetailPrice + voidSalePriceByProduct
+                    totalProductRetailPrice = totalProductRetailPrice + salePrice
                     totalProductSale = totalProductSale + 0
-                    totalProductSalePrice = totalProductSalePrice + voidSalePriceByProduct
+                    totalProductSalePrice = totalProductSalePrice + salePrice
                     retailVoidSalePrice = retailVoidSalePrice + 0
 
                 Else
@@ -1048,13 +1048,13 @@ Public Class StReports
             Else
                 classText3 = "smallText"
                 totalProductRev = totalProductRev + dtTable.Rows(i).Item("TotalRetailPrice")
-                totalProductDisc = totalProductDisc + voidSaleDiscountByProduct
+                totalProductDisc = totalProductDisc + saleDiscount
                 totalProductPayPrice = totalProductPayPrice + (dtTable.Rows(i).Item("ServiceCharge") + dtTable.Rows(i).Item("ServiceChargeVAT"))
                 totalProductDiscount = totalProductDiscount + dtTable.Rows(i).Item("ServiceChargeVAT")
 
-                totalProductRetailPrice = totalProductRetailPrice + voidSalePriceByProduct
+                totalProductRetailPrice = totalProductRetailPrice + salePrice
                 totalProductSale = totalProductSale + 0
-                totalProductSalePrice = totalProductSalePrice + voidSalePriceByProduct
+                totalProductSalePrice = totalProductSalePrice + salePrice
                 retailVoidSalePrice = retailVoidSalePrice + 0
 
             End If
@@ -1102,10 +1102,10 @@ Public Class StReports
             sDetails = sDetails.Append("<td align=""right"" class=""" & classText3 & """>" & Format(dtTable.Rows(i).Item("TotalRetailPrice"), formatOfNumber.Rows(0).Item("CurrencyFormat")) & "</td>")
 
             ' ---- Display Product's Discount ---- 
-            sDetails = sDetails.Append("<td align=""right"" class=""" & classText3 & """>" & Format(voidSaleDiscountByProduct, formatOfNumber.Rows(0).Item("CurrencyFormat")) & "</td>")
+            sDetails = sDetails.Append("<td align=""right"" class=""" & classText3 & """>" & Format(saleDiscount, formatOfNumber.Rows(0).Item("CurrencyFormat")) & "</td>")
 
             ' ---- Display Product's Revenue ---- 
-            sDetails = sDetails.Append("<td align=""right"" class=""" & classText3 & """>" & Format(voidSalePriceByProduct, formatOfNumber.Rows(0).Item("CurrencyFormat")) & "</td>")
+            sDetails = sDetails.Append("<td align=""right"" class=""" & classText3 & """>" & Format(salePrice, formatOfNumber.Rows(0).Item("CurrencyFormat")) & "</td>")
 
             totalQty = 0
             totalPrice = 0
