@@ -1178,7 +1178,7 @@ Public Class StReports
         Dim totalPrice As Double
         Dim classText3 As String
         Dim totalProductDiscount, totalQty, totalSalePrice As Double
-        Dim tmpDate As String
+        Dim VATTypeStr As String
 
         If TransactionID > 0 And ComputerID > 0 Then
             SQLCmd = SQLCmd & " AND a.TransactionID=" & TransactionID.ToString & " AND a.ComputerID=" & ComputerID.ToString
@@ -1271,14 +1271,14 @@ Public Class StReports
             End If
 
             If dt.Rows(i).Item("VATType") = 0 Then
-                tmpDate = "N"
+                VATTypeStr = "N"
             ElseIf dt.Rows(i).Item("VATType") = 1 Then
-                tmpDate = "V"
+                VATTypeStr = "V"
             Else
-                tmpDate = "E"
+                VATTypeStr = "E"
             End If
 
-            sDetails = sDetails.Append("<td align=""center"" class=""" & classText3 & """>" & tmpDate & "</td>")
+            sDetails = sDetails.Append("<td align=""center"" class=""" & classText3 & """>" & VATTypeStr & "</td>")
             sDetails = sDetails.Append("</tr>")
 
             If dt.Rows(i).Item("ProductSetType") >= 0 Then
