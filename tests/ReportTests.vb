@@ -1,4 +1,4 @@
-'One test a job of StReports, as the back office's pages call it, on the rows of data.sql
+'The reports of StReports, as the back office's pages call them, on the rows of data.sql
 <Collection("database")>
 Public Class ReportTests
 
